@@ -95,10 +95,10 @@ static const double UNIT_NS[7] = {1, 1e3, 1e6, 1e9, 60e9, 3600e9, 86400e9};
 #define AI_MAX_RATE 250000.0
 #define AO_MAX_RATE 500000.0
 #define MIN_RATE 1.0
-#define AO_DEPTH 65536
+#define BUFFER_DEPTH 65536
 
 typedef struct {
-    U32 inited, started, triggered, finite, wanted;
+    U32 inited, started, triggered, finite, wanted; /* wanted: samples a channel of a finite AI task */
     int64_t done;                  /* samples a channel delivered (AI) or put out (AO) */
     U32 nInit, nStart, nStop, nRelease;
 } TASK;
@@ -115,7 +115,7 @@ typedef struct {
     U32 hasAoSaved, aoRange[2];
     TASK ao;
     double aoOut[2], aoPending[2];
-    U32 aoHasPending[2];
+    U32 aoHasPending[2], aoQueued; /* samples a channel written and not yet put out */
     U32 ctrOn[2], ctr[2];
     uint16_t calOffset[2][6], calGain[2][6];
 } CARD;
@@ -549,7 +549,7 @@ static U32 ai_avail(const TASK *t)
 {
     if (!t->started || !t->triggered)
         return 0;
-    return t->finite ? t->wanted - (U32)t->done : AO_DEPTH;
+    return t->finite ? t->wanted - (U32)t->done : BUFFER_DEPTH;
 }
 
 API(BOOL, AI_GetStatus)(void *hDevice, STATUS *p)
@@ -667,7 +667,7 @@ API(BOOL, AI_ScaleVoltToBin)(RANGE_INFO *r, uint16_t *codes, double *volts, U32 
 #endif
 
 /* ---------------------------------------------------------------- analog output */
-API(BOOL, AO_GetMainInfo)(void *hDevice, MAIN_INFO *p) { fill_main(p, 2, 6, 0, AO_DEPTH); return TRUE; }
+API(BOOL, AO_GetMainInfo)(void *hDevice, MAIN_INFO *p) { fill_main(p, 2, 6, 0, BUFFER_DEPTH); return TRUE; }
 API(BOOL, AO_GetRateInfo)(void *hDevice, RATE_INFO *p) { fill_rate(p, AO_MAX_RATE); return TRUE; }
 
 API(BOOL, AO_GetVoltRangeInfo)(void *hDevice, U32 nChannel, U32 nSampleRange, RANGE_INFO *p)
@@ -740,8 +740,8 @@ static void ao_update(CARD *card)
             card->aoOut[ch] = card->aoPending[ch];
             card->aoHasPending[ch] = 0;
         }
-    card->ao.done += card->ao.wanted;
-    card->ao.wanted = 0;
+    card->ao.done += card->aoQueued;
+    card->aoQueued = 0;
 }
 
 API(BOOL, AO_InitTask)(void *hDevice, AO_PARAM *p, void *pSampEvent)
@@ -754,7 +754,7 @@ API(BOOL, AO_InitTask)(void *hDevice, AO_PARAM *p, void *pSampEvent)
         if (p->CHParam[ch].bChannelEn)
             card->aoRange[ch] = p->CHParam[ch].nSampleRange;
     card->ao.inited = 1;
-    card->ao.started = card->ao.triggered = card->ao.wanted = 0;
+    card->ao.started = card->ao.triggered = card->aoQueued = 0;
     card->ao.done = 0;
     card->ao.nInit++;
     return TRUE;
@@ -765,9 +765,7 @@ API(BOOL, AO_StartTask)(void *hDevice)
     CARD *card = CARD_OF(hDevice);
     if (!card->ao.inited)
         return FALSE;
-    U32 pending = card->ao.wanted;
     start_task(&card->ao, card->aoParam.bDTriggerEn || card->aoParam.bATriggerEn, card->aoParam.nSampleMode, 0);
-    card->ao.wanted = pending; /* here: samples a channel written and not yet put out */
     ao_update(card);
     return TRUE;
 }
@@ -785,7 +783,7 @@ API(BOOL, AO_SendSoftTrig)(void *hDevice)
 API(BOOL, AO_GetStatus)(void *hDevice, STATUS *p)
 {
     TASK *t = &CARD_OF(hDevice)->ao;
-    fill_status(p, t, AO_DEPTH - t->wanted);
+    fill_status(p, t, BUFFER_DEPTH - CARD_OF(hDevice)->aoQueued);
     return TRUE;
 }
 
@@ -806,17 +804,17 @@ static BOOL ao_write(void *hDevice, const double *volts, const uint16_t *codes, 
     for (U32 ch = 0; ch < 2; ch++)
         if (card->aoParam.CHParam[ch].bChannelEn)
             chans[count++] = ch;
-    U32 room = AO_DEPTH - card->ao.wanted, take = n < room ? n : room;
+    U32 room = BUFFER_DEPTH - card->aoQueued, take = n < room ? n : room;
     for (U32 k = 0; k < count && take; k++) {
         U32 ch = chans[k], i = (take - 1) * count + k;
         fill_range(&r, card->aoRange[ch], AO_RANGES[card->aoRange[ch]]);
         card->aoPending[ch] = to_volt(&r, codes ? codes[i] : to_code(&r, volts[i]));
         card->aoHasPending[ch] = 1;
     }
-    card->ao.wanted += take;
+    card->aoQueued += take;
     ao_update(card);
     *pWritten = take;
-    *pAvail = AO_DEPTH - card->ao.wanted;
+    *pAvail = BUFFER_DEPTH - card->aoQueued;
     return take == n;
 }
 
