@@ -115,7 +115,7 @@ typedef struct {
     U32 hasAoSaved, aoRange[2];
     TASK ao;
     double aoOut[2], aoPending[2];
-    U32 aoHasPending[2], aoQueued; /* samples a channel written and not yet put out */
+    U32 aoQueued; /* samples a channel written and not yet put out */
     U32 ctrOn[2], ctr[2];
     uint16_t calOffset[2][6], calGain[2][6];
 } CARD;
@@ -213,6 +213,14 @@ static BOOL valid_timing(U32 mode, U32 clock, double rate, double maxRate, U32 s
            !(mode == 2 && samps == 0);
 }
 
+static void init_task(TASK *t)
+{
+    t->inited = 1;
+    t->started = t->triggered = 0;
+    t->done = 0;
+    t->nInit++;
+}
+
 /* A task is triggered at start, unless a digital or analog trigger is enabled: then on SendSoftTrig. */
 static void start_task(TASK *t, U32 trigEn, U32 mode, U32 samps)
 {
@@ -222,6 +230,28 @@ static void start_task(TASK *t, U32 trigEn, U32 mode, U32 samps)
     t->wanted = samps;
     t->done = 0;
     t->nStart++;
+}
+
+static BOOL soft_trig(TASK *t)
+{
+    if (!t->started)
+        return FALSE;
+    t->triggered = 1;
+    return TRUE;
+}
+
+static BOOL stop_task(TASK *t)
+{
+    t->started = 0;
+    t->nStop++;
+    return TRUE;
+}
+
+static BOOL release_task(TASK *t)
+{
+    t->inited = t->started = 0;
+    t->nRelease++;
+    return TRUE;
 }
 
 static double now_ns(void)
@@ -240,6 +270,8 @@ static BOOL wait_triggered(const volatile TASK *t, double fTimeout)
     return t->triggered;
 }
 
+static BOOL wait_done(const TASK *t, double fTimeout) { return t->started && t->finite && wait_triggered(t, fTimeout); }
+
 /* ---------------------------------------------------------------- device */
 #ifdef ETHERNET
 static BOOL parse_ip(const char *s, U32 *addr)
@@ -256,11 +288,8 @@ static void *create(const char *ip)
     U32 addr;
     if (!parse_ip(ip, &addr))
         return NULL;
-    int known = 0;
-    for (int i = 0; i < 16 && cards[i]; i++)
-        known |= cards[i]->addr == addr;
     CARD *card = card_at(addr);
-    if (card && !known) {
+    if (card && !card->net.strIP[0]) { /* opened for the first time */
         NET_INFO_W *n = &card->net;
         snprintf(n->strIP, 16, "%u.%u.%u.%u", addr >> 24, addr >> 16 & 255, addr >> 8 & 255, addr & 255);
         strcpy(n->strSubnetMask, "255.255.255.0");
@@ -520,9 +549,7 @@ API(BOOL, AI_InitTask)(void *hDevice, AI_PARAM *p, void *pSampEvent)
     if (!JOIN(PFX, AI_VerifyParam)(hDevice, p))
         return FALSE;
     card->aiParam = *p;
-    card->ai.inited = 1;
-    card->ai.started = card->ai.triggered = 0;
-    card->ai.nInit++;
+    init_task(&card->ai);
     return TRUE;
 }
 
@@ -536,14 +563,7 @@ API(BOOL, AI_StartTask)(void *hDevice)
     return TRUE;
 }
 
-API(BOOL, AI_SendSoftTrig)(void *hDevice)
-{
-    CARD *card = CARD_OF(hDevice);
-    if (!card->ai.started)
-        return FALSE;
-    card->ai.triggered = 1;
-    return TRUE;
-}
+API(BOOL, AI_SendSoftTrig)(void *hDevice) { return soft_trig(&CARD_OF(hDevice)->ai); }
 
 static U32 ai_avail(const TASK *t)
 {
@@ -561,11 +581,7 @@ API(BOOL, AI_GetStatus)(void *hDevice, STATUS *p)
     return TRUE;
 }
 
-API(BOOL, AI_WaitUntilTaskDone)(void *hDevice, double fTimeout)
-{
-    TASK *t = &CARD_OF(hDevice)->ai;
-    return t->started && t->finite && wait_triggered(t, fTimeout);
-}
+API(BOOL, AI_WaitUntilTaskDone)(void *hDevice, double fTimeout) { return wait_done(&CARD_OF(hDevice)->ai, fTimeout); }
 
 /* The signal each channel samples now: the selected one, clipped to the task's range. */
 static int32_t ai_code(CARD *card, RANGE_INFO *r)
@@ -609,19 +625,8 @@ API(BOOL, AI_ReadBinary)(void *hDevice, uint16_t *nBinArray, U32 nReadSampsPerCh
     return ai_read(hDevice, NULL, nBinArray, nReadSampsPerChan, pSampsPerChanRead, pAvailSampsPerChan, fTimeout);
 }
 
-API(BOOL, AI_StopTask)(void *hDevice)
-{
-    CARD_OF(hDevice)->ai.started = 0;
-    CARD_OF(hDevice)->ai.nStop++;
-    return TRUE;
-}
-
-API(BOOL, AI_ReleaseTask)(void *hDevice)
-{
-    CARD_OF(hDevice)->ai.inited = CARD_OF(hDevice)->ai.started = 0;
-    CARD_OF(hDevice)->ai.nRelease++;
-    return TRUE;
-}
+API(BOOL, AI_StopTask)(void *hDevice) { return stop_task(&CARD_OF(hDevice)->ai); }
+API(BOOL, AI_ReleaseTask)(void *hDevice) { return release_task(&CARD_OF(hDevice)->ai); }
 
 /* The gain info, where one is given, divides the volts a code stands for. */
 static void scale_to_volt(const RANGE_INFO *r, const GAIN_INFO *g, double *volts, const uint16_t *codes, U32 n,
@@ -736,10 +741,8 @@ static void ao_update(CARD *card)
     if (card->aoParam.nSampleMode != 0 && !(card->ao.started && card->ao.triggered))
         return;
     for (int ch = 0; ch < 2; ch++)
-        if (card->aoHasPending[ch]) {
+        if (card->aoQueued && card->aoParam.CHParam[ch].bChannelEn)
             card->aoOut[ch] = card->aoPending[ch];
-            card->aoHasPending[ch] = 0;
-        }
     card->ao.done += card->aoQueued;
     card->aoQueued = 0;
 }
@@ -753,10 +756,8 @@ API(BOOL, AO_InitTask)(void *hDevice, AO_PARAM *p, void *pSampEvent)
     for (int ch = 0; ch < 2; ch++)
         if (p->CHParam[ch].bChannelEn)
             card->aoRange[ch] = p->CHParam[ch].nSampleRange;
-    card->ao.inited = 1;
-    card->ao.started = card->ao.triggered = card->aoQueued = 0;
-    card->ao.done = 0;
-    card->ao.nInit++;
+    card->aoQueued = 0;
+    init_task(&card->ao);
     return TRUE;
 }
 
@@ -772,11 +773,9 @@ API(BOOL, AO_StartTask)(void *hDevice)
 
 API(BOOL, AO_SendSoftTrig)(void *hDevice)
 {
-    CARD *card = CARD_OF(hDevice);
-    if (!card->ao.started)
+    if (!soft_trig(&CARD_OF(hDevice)->ao))
         return FALSE;
-    card->ao.triggered = 1;
-    ao_update(card);
+    ao_update(CARD_OF(hDevice));
     return TRUE;
 }
 
@@ -787,11 +786,7 @@ API(BOOL, AO_GetStatus)(void *hDevice, STATUS *p)
     return TRUE;
 }
 
-API(BOOL, AO_WaitUntilTaskDone)(void *hDevice, double fTimeout)
-{
-    TASK *t = &CARD_OF(hDevice)->ao;
-    return t->started && t->finite && wait_triggered(t, fTimeout);
-}
+API(BOOL, AO_WaitUntilTaskDone)(void *hDevice, double fTimeout) { return wait_done(&CARD_OF(hDevice)->ao, fTimeout); }
 
 /* Samples interleaved over the enabled channels, each clipped to its channel's range. */
 static BOOL ao_write(void *hDevice, const double *volts, const uint16_t *codes, U32 n, U32 *pWritten, U32 *pAvail)
@@ -809,7 +804,6 @@ static BOOL ao_write(void *hDevice, const double *volts, const uint16_t *codes, 
         U32 ch = chans[k], i = (take - 1) * count + k;
         fill_range(&r, card->aoRange[ch], AO_RANGES[card->aoRange[ch]]);
         card->aoPending[ch] = to_volt(&r, codes ? codes[i] : to_code(&r, volts[i]));
-        card->aoHasPending[ch] = 1;
     }
     card->aoQueued += take;
     ao_update(card);
@@ -848,19 +842,8 @@ API(BOOL, AO_ReadbackBinary)(void *hDevice, uint16_t *nBinArray)
     return TRUE;
 }
 
-API(BOOL, AO_StopTask)(void *hDevice)
-{
-    CARD_OF(hDevice)->ao.started = 0;
-    CARD_OF(hDevice)->ao.nStop++;
-    return TRUE;
-}
-
-API(BOOL, AO_ReleaseTask)(void *hDevice)
-{
-    CARD_OF(hDevice)->ao.inited = CARD_OF(hDevice)->ao.started = 0;
-    CARD_OF(hDevice)->ao.nRelease++;
-    return TRUE;
-}
+API(BOOL, AO_StopTask)(void *hDevice) { return stop_task(&CARD_OF(hDevice)->ao); }
+API(BOOL, AO_ReleaseTask)(void *hDevice) { return release_task(&CARD_OF(hDevice)->ao); }
 
 /* ---------------------------------------------------------------- AO calibration */
 API(BOOL, AO_EnableCal)(void *hDevice, BOOL bEnable) { CARD_OF(hDevice)->calEnabled = bEnable != 0; return TRUE; }
