@@ -55,7 +55,7 @@ public class JobTests : IDisposable
         IntPtr moved = USB5631E_DEV_CreateW("127.0.0.2", 1000, 1000);
         var w = new DEVICE_NET_INFO_W();
         Assert.True(USB5631E_GetNetCfgW(moved, ref w));
-        Assert.Equal("127.0.0.2", Text(Bytes(ref w).Slice(0)));
+        Assert.Equal("127.0.0.2", Text(Bytes(ref w)));
         Assert.Equal("255.0.0.0", Text(Bytes(ref w).Slice(16)));
         Assert.Equal("02-00-7F-00-00-01", Text(Bytes(ref w).Slice(48)));
 
