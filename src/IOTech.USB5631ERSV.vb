@@ -57,8 +57,8 @@ Module USB5631ERSV
     ''' the native side makes back into the caller's variable.
     ''' </summary>
     Public Declare Function USB5631E_FILE_Create Lib "USB5631E.dll" (<MarshalAs(UnmanagedType.VBByRefStr)> ByRef strFileName As String, ByVal nOptMode As Integer) As IntPtr
-    Public Declare Function USB5631E_FILE_Read Lib "USB5631E.dll" (ByVal hFile As IntPtr, ByRef pDataBuffer As IntPtr, ByVal nSizeBytes As UInt32) As UInt32
-    Public Declare Function USB5631E_FILE_Write Lib "USB5631E.dll" (ByVal hFile As IntPtr, ByRef pDataBuffer As IntPtr, ByVal nSizeBytes As UInt32) As UInt32
+    Public Declare Function USB5631E_FILE_Read Lib "USB5631E.dll" (ByVal hFile As IntPtr, ByVal pDataBuffer As Byte(), ByVal nSizeBytes As UInt32) As UInt32
+    Public Declare Function USB5631E_FILE_Write Lib "USB5631E.dll" (ByVal hFile As IntPtr, ByVal pDataBuffer As Byte(), ByVal nSizeBytes As UInt32) As UInt32
     Public Declare Function USB5631E_FILE_GetLength Lib "USB5631E.dll" (ByVal hFile As IntPtr) As UInt64
     ''' <summary>
     ''' Long is 64-bit and signed, so an offset can be negative to move backwards from

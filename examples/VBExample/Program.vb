@@ -21,20 +21,17 @@ Module Program
         Console.WriteLine("Card at {0}: DLL {1:X4}, driver {2:X4}, firmware {3:X4}, serial {4}", address, dllVer, driverVer, firmwareVer, serial)
         Console.WriteLine("AI self-calibration: " & If(USB5631E_AI_SelfCal(hDevice), "done", "failed"))
 
-        ' FILE_Write and FILE_Read take the address of the IntPtr passed: the bytes lie in it.
-        Dim data(0) As IntPtr
-        data(0) = New IntPtr(BitConverter.ToInt64(New Byte() {72, 101, 108, 108, 111, 0, 0, 0}, 0))
+        Dim data As Byte() = System.Text.Encoding.ASCII.GetBytes("Hello, world")
         Dim hFile As IntPtr = USB5631E_FILE_Create(fileName, USB5631E_FILE_OPTMODE_CREATE_ALWAYS)
         If hFile = IntPtr.Zero Then
             Console.Error.WriteLine("Cannot create " & fileName & ".")
             Return 1
         End If
-        Dim written As UInteger = USB5631E_FILE_Write(hFile, data(0), 5)
+        Dim written As UInteger = USB5631E_FILE_Write(hFile, data, CUInt(data.Length))
         USB5631E_FILE_SetOffset(hFile, 0, USB5631E_FILE_BASEMODE_BEGIN)
-        Dim back(0) As IntPtr
-        Dim read As UInteger = USB5631E_FILE_Read(hFile, back(0), 8)
-        Dim bytes As Byte() = BitConverter.GetBytes(back(0).ToInt64())
-        Console.WriteLine("Wrote {0} bytes, read {1}: {2}", written, read, BitConverter.ToString(bytes, 0, CInt(read)))
+        Dim back(63) As Byte
+        Dim read As UInteger = USB5631E_FILE_Read(hFile, back, 64)
+        Console.WriteLine("Wrote {0} bytes, read {1}: {2}", written, read, System.Text.Encoding.ASCII.GetString(back, 0, CInt(read)))
         Console.WriteLine("File length: {0} bytes", USB5631E_FILE_GetLength(hFile))
         USB5631E_FILE_Release(hFile)
         Console.WriteLine("Free disk bytes: {0}", USB5631E_FILE_GetDiskFreeBytes(fileName))

@@ -72,22 +72,19 @@ Public Class JobTests
         Assert.Equal(0UI, physIdx)
     End Sub
 
-    ' FILE_Read and FILE_Write get the address of the IntPtr passed, so the data lies in the
-    ' array's first elements.
     <Fact>
     Public Sub J18_EthernetFileHelpers()
-        Dim buffer(1) As IntPtr
-        buffer(0) = New IntPtr(BitConverter.ToInt64(New Byte() {11, 22, 33, 44, 55, 66, 0, 0}, 0))
+        Dim data As Byte() = {11, 22, 33, 44, 55, 66, 77, 88, 99, 110, 121, 132}
         Dim hFile As IntPtr = USB5631E_FILE_Create(path, USB5631E_FILE_OPTMODE_CREATE_ALWAYS)
         Assert.NotEqual(IntPtr.Zero, hFile)
-        Assert.Equal(6UI, USB5631E_FILE_Write(hFile, buffer(0), 6))
-        Assert.Equal(6UL, USB5631E_FILE_GetLength(hFile))
+        Assert.Equal(12UI, USB5631E_FILE_Write(hFile, data, 12))
+        Assert.Equal(12UL, USB5631E_FILE_GetLength(hFile))
         Assert.True(USB5631E_FILE_SetOffset(hFile, 2, USB5631E_FILE_BASEMODE_BEGIN))
-        Dim back(1) As IntPtr
-        Assert.Equal(4UI, USB5631E_FILE_Read(hFile, back(0), 16))
-        Assert.Equal(New Byte() {33, 44, 55, 66, 0, 0, 0, 0}, BitConverter.GetBytes(back(0).ToInt64()))
+        Dim back(15) As Byte
+        Assert.Equal(10UI, USB5631E_FILE_Read(hFile, back, 16))
+        Assert.Equal(New Byte() {33, 44, 55, 66, 77, 88, 99, 110, 121, 132, 0, 0, 0, 0, 0, 0}, back)
         Assert.True(USB5631E_FILE_Release(hFile))
-        Assert.Equal(New Byte() {11, 22, 33, 44, 55, 66}, File.ReadAllBytes(path))
+        Assert.Equal(data, File.ReadAllBytes(path))
         Dim dir As String = System.IO.Path.GetTempPath()
         Assert.True(USB5631E_FILE_GetDiskFreeBytes(dir) > 0)
     End Sub
@@ -134,9 +131,9 @@ Public Class JobTests
         Assert.Equal(IntPtr.Zero, USB5631E_FILE_Create(path, USB5631E_FILE_OPTMODE_CREATE_NEW))
         Dim hFile As IntPtr = USB5631E_FILE_Create(path, USB5631E_FILE_OPTMODE_OPEN_EXISTING)
         Assert.True(USB5631E_FILE_SetOffset(hFile, -3, USB5631E_FILE_BASEMODE_END))
-        Dim back(0) As IntPtr
-        Assert.Equal(3UI, USB5631E_FILE_Read(hFile, back(0), 8))
-        Assert.Equal(&H90807L, back(0).ToInt64())
+        Dim back(7) As Byte
+        Assert.Equal(3UI, USB5631E_FILE_Read(hFile, back, 8))
+        Assert.Equal(New Byte() {7, 8, 9, 0, 0, 0, 0, 0}, back)
         Assert.False(USB5631E_FILE_SetOffset(hFile, -20, USB5631E_FILE_BASEMODE_END))
         USB5631E_FILE_Release(hFile)
         File.Delete(path)
