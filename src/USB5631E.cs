@@ -687,7 +687,7 @@ namespace Sys
         //操作空间管理类
         [DllImport("USB5631E.DLL")]
         public static extern System.IntPtr USB5631E_DEV_CreateA(string strIPAddr, int nSendTimeout, int nRecvTimeout);
-        [DllImport("USB5631E.DLL")]
+        [DllImport("USB5631E.DLL", CharSet = CharSet.Unicode)]
         public static extern System.IntPtr USB5631E_DEV_CreateW(string strIPAddr, int nSendTimeout, int nRecvTimeout);
         [DllImport("USB5631E.DLL")]
         public static extern bool USB5631E_GetNetCfgA(System.IntPtr hDevice, ref DEVICE_NET_INFO_A pNetInfo);

@@ -248,12 +248,11 @@ namespace Sys
 
         /// <summary>
         /// The EntryPoint repeats the USB5631_ prefix, so the native export must carry that exact
-        /// doubled name or the first call throws EntryPointNotFoundException. strUnitType is passed
-        /// by ref as a single SByte, so the library gets the address of one byte, not a string
-        /// buffer.
+        /// doubled name or the first call throws EntryPointNotFoundException. The library writes
+        /// the unit's name into strUnitType, so give it room for the name and its terminator.
         /// </summary>
         [DllImport("USB5631.DLL", EntryPoint = "USB5631_USB5631_AUX_GetCPUTime")]
-        public static extern Double USB5631_USB5631_AUX_GetCPUTime(int nUnitType, ref int pRetUnitType, ref SByte strUnitType);
+        public static extern Double USB5631_USB5631_AUX_GetCPUTime(int nUnitType, ref int pRetUnitType, System.Text.StringBuilder strUnitType);
         #endregion
     }
 }

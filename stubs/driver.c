@@ -300,7 +300,18 @@ static void *create(const char *ip)
 }
 
 API(void *, DEV_CreateA)(const char *strIPAddr, int nSendTimeout, int nRecvTimeout) { return create(strIPAddr); }
-API(void *, DEV_CreateW)(const char *strIPAddr, int nSendTimeout, int nRecvTimeout) { return create(strIPAddr); }
+
+/* The wide call gets UTF-16; an address is plain ASCII, so anything else or longer is no card. */
+API(void *, DEV_CreateW)(const uint16_t *strIPAddr, int nSendTimeout, int nRecvTimeout)
+{
+    char ip[16] = {0};
+    for (size_t i = 0; strIPAddr && strIPAddr[i]; i++) {
+        if (i == sizeof(ip) - 1 || strIPAddr[i] > 127)
+            return NULL;
+        ip[i] = (char)strIPAddr[i];
+    }
+    return create(ip);
+}
 
 static void get_net(void *hDevice, char *ip, char *mask, char *gw, char *mac, size_t macSize)
 {
@@ -1023,18 +1034,13 @@ static double cpu_time(int nUnitType, int *pRetUnitType)
 }
 
 #ifdef ETHERNET
-API(double, AUX_GetCPUTime)(int nUnitType, int *pRetUnitType, char *strUnitType)
+API(double, AUX_GetCPUTime)
+#else
+API(double, USB5631_AUX_GetCPUTime)
+#endif
+(int nUnitType, int *pRetUnitType, char *strUnitType)
 {
     double t = cpu_time(nUnitType, pRetUnitType);
     strcpy(strUnitType, UNIT_NAMES[*pRetUnitType]);
     return t;
 }
-#else
-/* The binding passes the address of one byte: only the name's first character fits. */
-API(double, USB5631_AUX_GetCPUTime)(int nUnitType, int *pRetUnitType, char *strUnitType)
-{
-    double t = cpu_time(nUnitType, pRetUnitType);
-    *strUnitType = UNIT_NAMES[*pRetUnitType][0];
-    return t;
-}
-#endif

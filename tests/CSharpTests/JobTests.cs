@@ -53,6 +53,7 @@ public class JobTests : IDisposable
         a.strSubnetMask = "255.0.0.0";
         Assert.True(USB5631E_SetNetCfgA(eth, ref a));
         IntPtr moved = USB5631E_DEV_CreateW("127.0.0.2", 1000, 1000);
+        Assert.NotEqual(IntPtr.Zero, moved);
         var w = new DEVICE_NET_INFO_W();
         Assert.True(USB5631E_GetNetCfgW(moved, ref w));
         Assert.Equal("127.0.0.2", Text(Bytes(ref w)));
@@ -525,18 +526,18 @@ public class JobTests : IDisposable
         }
 
         int unit = -1;
-        sbyte name = 0;
-        double t0 = USB5631_USB5631_AUX_GetCPUTime(USB5631_UNIT_TYPE_MS, ref unit, ref name);
+        var name = new StringBuilder(8);
+        double t0 = USB5631_USB5631_AUX_GetCPUTime(USB5631_UNIT_TYPE_MS, ref unit, name);
         var watch = Stopwatch.StartNew();
         Assert.True(USB5631_AUX_DelayTime(30000));
         Assert.True(watch.ElapsedMilliseconds >= 29);
-        double t1 = USB5631_USB5631_AUX_GetCPUTime(USB5631_UNIT_TYPE_MS, ref unit, ref name);
-        Assert.Equal((USB5631_UNIT_TYPE_MS, (sbyte)'m'), (unit, name));
+        double t1 = USB5631_USB5631_AUX_GetCPUTime(USB5631_UNIT_TYPE_MS, ref unit, name);
+        Assert.Equal((USB5631_UNIT_TYPE_MS, "ms"), (unit, name.ToString()));
         Assert.InRange(t1 - t0, 29, 1000);
-        double auto = USB5631_USB5631_AUX_GetCPUTime(USB5631_UNIT_TYPE_AUTO, ref unit, ref name);
+        double auto = USB5631_USB5631_AUX_GetCPUTime(USB5631_UNIT_TYPE_AUTO, ref unit, name);
         Assert.InRange(unit, USB5631_UNIT_TYPE_NS, USB5631_UNIT_TYPE_D);
         Assert.True(auto >= 1);
-        Assert.Equal(auto, USB5631_USB5631_AUX_GetCPUTime(unit, ref unit, ref name), auto * 1e-3);
+        Assert.Equal(auto, USB5631_USB5631_AUX_GetCPUTime(unit, ref unit, name), auto * 1e-3);
     }
 
     [Fact]
