@@ -140,7 +140,7 @@ namespace Sys
         [DllImport("USB5631.DLL", EntryPoint = "USB5631_DEV_GetPhysIdx")]
         public static extern bool USB5631_DEV_GetPhysIdx(IntPtr hDevice, ref uint pPhysIdx);
         [DllImport("USB5631.DLL", EntryPoint = "USB5631_DEV_SetPhysIdx")]
-        public static extern bool USB5631_DEV_SetPhysIdx(IntPtr hDevice, uint pPhysIdx);
+        public static extern bool USB5631_DEV_SetPhysIdx(IntPtr hDevice, uint nPhysIdx);
 
 
         /// <summary>
@@ -160,7 +160,7 @@ namespace Sys
         /// uint.
         /// </summary>
         [DllImport("USB5631.DLL", EntryPoint = "USB5631_DEV_SetUserPID")]
-        public static extern bool USB5631_DEV_SetUserPID(IntPtr hDevice, uint pUserPID);
+        public static extern bool USB5631_DEV_SetUserPID(IntPtr hDevice, uint nUserPID);
         #endregion
 
         #region 辅助函数
@@ -198,10 +198,10 @@ namespace Sys
 
         /// <summary>
         /// The length is unsigned 64-bit, so files past 4 GB still report correctly. The argument
-        /// is the file handle from USB5631_FILE_Create, despite the parameter name.
+        /// is the file handle from USB5631_FILE_Create.
         /// </summary>
         [DllImport("USB5631.DLL", EntryPoint = "USB5631_FILE_GetLength")]
-        public static extern UInt64 USB5631_FILE_GetLength(IntPtr hDevice);
+        public static extern UInt64 USB5631_FILE_GetLength(IntPtr hFile);
 
         /// <summary>
         /// nOffsetBytes is signed, so a negative value moves backwards from nBaseMode. nBaseMode
