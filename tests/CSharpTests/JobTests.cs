@@ -8,8 +8,8 @@ using static Sys.USB5631;
 using static Sys.USB5631E;
 using static Sys.USB5631RSV;
 
-// One test a job of JOBS.md (J1 to J15) through the C# bindings, against the stand-in in stubs/,
-// then the rules and error paths the jobs rest on. "Both" jobs run on the USB card and on the
+// One test for each task the C# bindings offer a caller, against the stand-in in stubs/, then the
+// rules and error paths those tasks rest on. What both cards offer runs on the USB card and on the
 // Ethernet card at 127.0.0.1, each through its own binding.
 public class JobTests : IDisposable
 {
@@ -27,7 +27,7 @@ public class JobTests : IDisposable
     static Span<byte> Bytes(ref DEVICE_NET_INFO_W info) => MemoryMarshal.AsBytes(MemoryMarshal.CreateSpan(ref info, 1));
 
     [Fact]
-    public void J01_OpenUsbCard()
+    public void OpenUsbCard()
     {
         Assert.Equal(1u, USB5631_DEV_GetCount());
         Assert.NotEqual(IntPtr.Zero, usb);
@@ -42,7 +42,7 @@ public class JobTests : IDisposable
     }
 
     [Fact]
-    public void J02_OpenEthernetCardAndSetItsNetwork()
+    public void OpenEthernetCardAndSetItsNetwork()
     {
         var a = new DEVICE_NET_INFO_A();
         Assert.True(USB5631E_GetNetCfgA(eth, ref a));
@@ -72,7 +72,7 @@ public class JobTests : IDisposable
     }
 
     [Fact]
-    public void J03_ConfigurePorts()
+    public void ConfigurePorts()
     {
         var p = new USB5631_PORT_PARAM();
         Assert.True(USB5631_Port_ResetParam(usb, ref p));
@@ -104,7 +104,7 @@ public class JobTests : IDisposable
     }
 
     [Fact]
-    public void J04_DigitalIO()
+    public void DigitalIO()
     {
         var p = new USB5631_PORT_PARAM();
         USB5631_Port_ResetParam(usb, ref p);
@@ -162,7 +162,7 @@ public class JobTests : IDisposable
     }
 
     [Fact]
-    public void J05_AnalogInputAcquisition()
+    public void AnalogInputAcquisition()
     {
         var p = UsbAiTask(USB5631_AI_SAMPSIGNAL_2D5V, USB5631_AI_SAMPMODE_FINITE, 3);
         var s = new USB5631_AI_STATUS();
@@ -207,7 +207,7 @@ public class JobTests : IDisposable
     }
 
     [Fact]
-    public void J06_AnalogInputInfoAndScaling()
+    public void AnalogInputInfoAndScaling()
     {
         var m = new USB5631_AI_MAIN_INFO();
         var r = new USB5631_AI_VOLT_RANGE_INFO();
@@ -250,7 +250,7 @@ public class JobTests : IDisposable
     }
 
     [Fact]
-    public void J07_AnalogInputParameterSets()
+    public void AnalogInputParameterSets()
     {
         var p = UsbAiTask(USB5631_AI_SAMPSIGNAL_AO1, USB5631_AI_SAMPMODE_FINITE, 100);
         p.fTriggerLevel = 1.5f;
@@ -278,7 +278,7 @@ public class JobTests : IDisposable
     }
 
     [Fact]
-    public void J08_AnalogOutput()
+    public void AnalogOutput()
     {
         var p = new USB5631_AO_PARAM();
         var s = new USB5631_AO_STATUS();
@@ -339,7 +339,7 @@ public class JobTests : IDisposable
     }
 
     [Fact]
-    public void J09_AnalogOutputInfoAndScaling()
+    public void AnalogOutputInfoAndScaling()
     {
         var m = new USB5631_AO_MAIN_INFO();
         var r = new USB5631_AO_VOLT_RANGE_INFO();
@@ -373,7 +373,7 @@ public class JobTests : IDisposable
     }
 
     [Fact]
-    public void J10_AnalogOutputParameterSets()
+    public void AnalogOutputParameterSets()
     {
         var p = new USB5631_AO_PARAM();
         Assert.True(USB5631_AO_ResetParam(usb, ref p));
@@ -399,7 +399,7 @@ public class JobTests : IDisposable
     }
 
     [Fact]
-    public void J11_Counters()
+    public void Counters()
     {
         uint count = 0;
         var c0 = new USB5631_CTR_PARAM { nGateMode = USB5631_CTR_GATEMODE_RISING_1, nInitValue = 100 };
@@ -424,7 +424,7 @@ public class JobTests : IDisposable
     }
 
     [Fact]
-    public void J12_UsbAnalogOutputCalibration()
+    public void UsbAnalogOutputCalibration()
     {
         byte[] offsets = { 1, 2, 3, 4, 5, 6, 7, 8, 9, 10, 11, 12 }, gains = new byte[12], back = new byte[12], backGains = new byte[12];
         Array.Fill(gains, (byte)0x80);
@@ -444,7 +444,7 @@ public class JobTests : IDisposable
     }
 
     [Fact]
-    public void J13_UsbIdentity()
+    public void UsbIdentity()
     {
         uint phys = 9, lgc = 9, pid = 0, dll = 0, driver = 0, firmware = 0, serial = 0;
         Assert.True(USB5631_DEV_SetPhysIdx(usb, 5));
@@ -466,7 +466,7 @@ public class JobTests : IDisposable
     }
 
     [Fact]
-    public void J14_UsbFileHelpers()
+    public void UsbFileHelpers()
     {
         string path = Path.Combine(Path.GetTempPath(), "cs-file-" + Environment.ProcessId);
         IntPtr buf = Marshal.AllocHGlobal(8);
@@ -501,7 +501,7 @@ public class JobTests : IDisposable
     [DllImport("libc")] static extern nint write(int fd, byte[] data, nint count);
 
     [Fact]
-    public void J15_UsbAuxCalls()
+    public void UsbAuxCalls()
     {
         // Standard input is a pipe of the test's own while kbhit and getch look at it.
         int[] fds = new int[2];

@@ -1,5 +1,5 @@
-' One test a job of JOBS.md (J16 to J19) through the Visual Basic module, against the stand-in in
-' stubs/, then the error paths they rest on. The device handle comes from the C# library, since the
+' One test for each task the Visual Basic module offers a caller, against the stand-in in stubs/,
+' then the error paths those tasks rest on. The device handle comes from the C# library, since the
 ' module has no create call.
 Public Class JobTests
     Implements IDisposable
@@ -19,7 +19,7 @@ Public Class JobTests
     Private Declare Function write Lib "libc" (ByVal fd As Integer, ByVal data As Byte(), ByVal count As IntPtr) As IntPtr
 
     <Fact>
-    Public Sub J16_EthernetCalibration()
+    Public Sub EthernetCalibration()
         Assert.NotEqual(IntPtr.Zero, hDevice)
         Assert.True(USB5631E_AI_SelfCal(hDevice))
         Dim ai As New USB5631E.USB5631E_AI_PARAM()
@@ -52,7 +52,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J17_EthernetIdentity()
+    Public Sub EthernetIdentity()
         Dim physIdx As UInteger, pid As UInteger, dll As UInteger, driver As UInteger, firmware As UInteger
         Dim serial As UInteger, other As UInteger
         Assert.True(USB5631E_DEV_SetPhysIdx(hDevice, 3))
@@ -73,7 +73,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J18_EthernetFileHelpers()
+    Public Sub EthernetFileHelpers()
         Dim data As Byte() = {11, 22, 33, 44, 55, 66, 77, 88, 99, 110, 121, 132}
         Dim hFile As IntPtr = USB5631E_FILE_Create(path, USB5631E_FILE_OPTMODE_CREATE_ALWAYS)
         Assert.NotEqual(IntPtr.Zero, hFile)
@@ -90,7 +90,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J19_EthernetAuxCalls()
+    Public Sub EthernetAuxCalls()
         ' Standard input is a pipe of the test's own while kbhit and getch look at it.
         Dim fds(1) As Integer
         Dim saved As Integer = dup(0)
