@@ -108,12 +108,20 @@ public class JobTests : IDisposable
     {
         var p = new USB5631_PORT_PARAM();
         USB5631_Port_ResetParam(usb, ref p);
-        p.CHParam0 = p.CHParam1 = new USB5631_PORT_CH_PARAM { nDIODir0 = 1, nDIODir1 = 1, nDIODir2 = 1, nDIODir3 = 1,
-            nDIODir4 = 1, nDIODir5 = 1, nDIODir6 = 1, nDIODir7 = 1 };
+        p.CHParam0 = p.CHParam1 = new USB5631_PORT_CH_PARAM
+        {
+            nDIODir0 = USB5631_PORT_DIR_DO, nDIODir1 = USB5631_PORT_DIR_DO, nDIODir2 = USB5631_PORT_DIR_DO,
+            nDIODir3 = USB5631_PORT_DIR_DO, nDIODir4 = USB5631_PORT_DIR_DO, nDIODir5 = USB5631_PORT_DIR_DO,
+            nDIODir6 = USB5631_PORT_DIR_DO, nDIODir7 = USB5631_PORT_DIR_DO
+        };
         Assert.True(USB5631_Port_Config(usb, ref p));
         var e = new USB5631E_PORT_PARAM();
-        e.CHParam0 = e.CHParam1 = new USB5631E_PORT_CH_PARAM { nDIODir0 = 1, nDIODir1 = 1, nDIODir2 = 1, nDIODir3 = 1,
-            nDIODir4 = 1, nDIODir5 = 1, nDIODir6 = 1, nDIODir7 = 1 };
+        e.CHParam0 = e.CHParam1 = new USB5631E_PORT_CH_PARAM
+        {
+            nDIODir0 = USB5631E_PORT_DIR_DO, nDIODir1 = USB5631E_PORT_DIR_DO, nDIODir2 = USB5631E_PORT_DIR_DO,
+            nDIODir3 = USB5631E_PORT_DIR_DO, nDIODir4 = USB5631E_PORT_DIR_DO, nDIODir5 = USB5631E_PORT_DIR_DO,
+            nDIODir6 = USB5631E_PORT_DIR_DO, nDIODir7 = USB5631E_PORT_DIR_DO
+        };
         Assert.True(USB5631E_Port_Config(eth, ref e));
 
         uint data = 0, line = 9;

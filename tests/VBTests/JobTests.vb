@@ -85,8 +85,7 @@ Public Class JobTests
         Assert.Equal(New Byte() {33, 44, 55, 66, 77, 88, 99, 110, 121, 132, 0, 0, 0, 0, 0, 0}, back)
         Assert.True(USB5631E_FILE_Release(hFile))
         Assert.Equal(data, File.ReadAllBytes(path))
-        Dim dir As String = System.IO.Path.GetTempPath()
-        Assert.True(USB5631E_FILE_GetDiskFreeBytes(dir) > 0)
+        Assert.True(USB5631E_FILE_GetDiskFreeBytes(System.IO.Path.GetTempPath()) > 0)
     End Sub
 
     <Fact>
